@@ -1,0 +1,124 @@
+Imports System.IO
+Imports System.Reflection
+Imports Microsoft.Win32
+
+''' <summary>
+''' Runs Form15 as the program makes it, on the stand-in UAG server that stubs/uag-server lays out,
+''' answering its message boxes in turn and keeping their texts.
+''' </summary>
+Public Class Form15Tests
+    Implements IDisposable
+
+    Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("UAG_SERVER")
+    Shared ReadOnly Tracelog As String = Server & "/UAG/common/bin/tracing/tracelog.exe"
+    Shared ReadOnly Session As String = Server & "/UAG/common/bin/tracing/sessions/Forefront_UAG"
+    Shared ReadOnly TraceInc As String = Server & "/UAG/von/InternalSite/inc/trace.inc"
+    Shared ReadOnly TraceFile As String = Server & "/C:/Windows/debug/Forefront_UAG.bin"
+    Shared ReadOnly Desktop As String = Server & "/Desktop"
+    Shared ReadOnly ExplorerLog As String = Server & "/explorer.log"
+    ReadOnly Answers As New Queue(Of DialogResult)
+    ReadOnly Messages As New List(Of String)
+    ReadOnly Answered As New HashSet(Of Form)
+    WithEvents MessageBoxPoll As Timer
+    Private Tool As Form15
+
+    Shared Sub New()
+        ' The stand-in C: drive is a folder of the server's; an explorer.exe ahead of the stand-in's
+        ' notes which folder it was shown, and what that folder held then.
+        Directory.SetCurrentDirectory(Server)
+        Directory.CreateDirectory(Server & "/spy")
+        File.WriteAllText(Server & "/spy/explorer.exe", "#!/bin/sh" & vbLf & "{ echo ""$1""; ls ""$1""; } > " & ExplorerLog & vbLf)
+        Process.Start("chmod", "+x " & Server & "/spy/explorer.exe").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", Server & "/spy:" & Environment.GetEnvironmentVariable("PATH"))
+    End Sub
+
+    Sub New()
+        If File.Exists(Session) Then Run(Tracelog, "-stop Forefront_UAG")
+        For Each leftOver In Directory.GetFiles(Desktop).Append(ExplorerLog)
+            File.Delete(leftOver)
+        Next
+    End Sub
+
+    Sub Dispose() Implements IDisposable.Dispose
+        MessageBoxPoll?.Dispose()
+        Tool?.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Shows a new Form15, as the program's start does; with a session left running, returns once
+    ''' the form's load has stopped it.
+    ''' </summary>
+    Private Function Show(Optional sessionLeftRunning As Boolean = True) As Form15
+        If sessionLeftRunning Then Run(Tracelog, "-start Forefront_UAG -f C:/Windows/debug/Forefront_UAG.bin")
+        MessageBoxPoll = New Timer With {.Interval = 50, .Enabled = True}
+        Tool = New Form15()
+        Tool.Show()
+        If sessionLeftRunning Then WaitFor(Function() Not File.Exists(Session))
+        Return Tool
+    End Function
+
+    Private Sub MessageBoxPoll_Tick(sender As Object, e As EventArgs) Handles MessageBoxPoll.Tick
+        For Each box In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal AndAlso Answered.Add(f)).ToList()
+            Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+            box.DialogResult = If(Answers.Count > 0, Answers.Dequeue(), DialogResult.OK)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Start Trace, then waits until the batch has enabled the last provider.
+    ''' </summary>
+    Private Sub StartTrace()
+        Tool.Trace.PerformClick()
+        WaitFor(Function() File.Exists(TraceFile) AndAlso File.ReadAllText(TraceFile).Contains("CF2F68FE-39B9-452a-8097-80BFF622DF7C"))
+    End Sub
+
+    Private Shared Sub WaitFor(condition As Func(Of Boolean))
+        Dim deadline = Date.Now.AddSeconds(20)
+        Do Until condition()
+            Assert.True(Date.Now < deadline, "timed out")
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    Private Shared Function Run(program As String, arguments As String) As String
+        Dim started = Process.Start(New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output = started.StandardOutput.ReadToEnd()
+        started.WaitForExit()
+        Return output
+    End Function
+
+    Private Shared Function CabOnDesktop() As String
+        Return Directory.GetFiles(Desktop, "*.cab").SingleOrDefault()
+    End Function
+
+    <Fact>
+    Public Sub StartOffAServerSaysSoAndEnds()
+        Using key = Registry.LocalMachine.OpenSubKey("SOFTWARE\WhaleCom\e-Gap\Configuration", True)
+            Dim installPath = key.GetValue("InstallPath")
+            key.DeleteValue("InstallPath")
+            Try
+                ' Under Mono, Show goes on after the load has ended the program, and meets the
+                ' disposed form.
+                Record.Exception(Function() Show(sessionLeftRunning:=False))
+            Finally
+                key.SetValue("InstallPath", installPath)
+            End Try
+        End Using
+        Assert.Equal({"Please run this program only on a UAG server!"}, Messages)
+        Assert.True(Tool.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheToolAndItsAuthor()
+        Show().About.PerformClick()
+        Assert.Equal({"UAG Trace Tool (c) 2012 By WellaVik"}, Messages)
+    End Sub
+
+    <Fact>
+    Public Sub ExitEndsTheProgram()
+        Show().ExitProggie.PerformClick()
+        Assert.True(Tool.IsDisposed)
+        Assert.Empty(Application.OpenForms)
+    End Sub
+End Class
