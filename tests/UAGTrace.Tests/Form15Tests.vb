@@ -121,4 +121,35 @@ Public Class Form15Tests
         Assert.True(Tool.IsDisposed)
         Assert.Empty(Application.OpenForms)
     End Sub
+
+    <Fact>
+    Public Sub StartOnTheServerStopsTheLeftSessionTurnsAspTracingOffAndHides()
+        File.WriteAllText(TraceInc, "trace_on = true")
+        Show()
+        Assert.EndsWith("session Forefront_UAG stopped", File.ReadAllText(TraceFile).TrimEnd())
+        Assert.Equal("trace_on = false", File.ReadAllText(TraceInc).Trim())
+        Assert.True(Tool.NotifyIcon1.Visible)
+        Assert.Equal({"Start Trace", "Enable ASP Tracing", "About", "Exit"}, Tool.NotifyIcon1.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Select(Function(item) item.Text))
+        WaitFor(Function() Not Tool.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub StartWithNoSessionRunningAndAspTracingOffLeavesBothSo()
+        File.WriteAllText(TraceInc, "trace_on = false")
+        Show(sessionLeftRunning:=False)
+        Assert.Empty(Messages)
+        Assert.False(File.Exists(Session))
+        Assert.Equal("trace_on = false", File.ReadAllText(TraceInc).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub AspTracingTurnsOnAndOffFromTheMenu()
+        File.WriteAllText(TraceInc, "trace_on = false")
+        Show().Internalsite.PerformClick()
+        Assert.Equal("Disable ASP Tracing", Tool.Internalsite.Text)
+        Assert.Equal("trace_on = true", File.ReadAllText(TraceInc).Trim())
+        Tool.Internalsite.PerformClick()
+        Assert.Equal("Enable ASP Tracing", Tool.Internalsite.Text)
+        Assert.Equal("trace_on = false", File.ReadAllText(TraceInc).Trim())
+    End Sub
 End Class
