@@ -23,11 +23,11 @@ Public Class Form15Tests
     Private Tool As Form15
 
     Shared Sub New()
-        ' The stand-in C: drive is a folder of the server's; an explorer.exe ahead of the stand-in's
-        ' notes which folder it was shown, and what that folder held then.
+        ' Under Mono c:\ is a folder of the working folder, so the tests work in the server's; an
+        ' explorer.exe ahead of the stand-in's notes which folder it was shown, and what it held then.
         Directory.SetCurrentDirectory(Server)
         Directory.CreateDirectory(Server & "/spy")
-        File.WriteAllText(Server & "/spy/explorer.exe", "#!/bin/sh" & vbLf & "{ echo ""$1""; ls ""$1""; } > " & ExplorerLog & vbLf)
+        File.WriteAllText(Server & "/spy/explorer.exe", "#!/bin/sh" & vbLf & "{ echo ""$1""; ls ""$1""; } > " & ExplorerLog & ".part; mv " & ExplorerLog & ".part " & ExplorerLog & vbLf)
         Process.Start("chmod", "+x " & Server & "/spy/explorer.exe").WaitForExit()
         Environment.SetEnvironmentVariable("PATH", Server & "/spy:" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
@@ -151,5 +151,67 @@ Public Class Form15Tests
         Tool.Internalsite.PerformClick()
         Assert.Equal("Enable ASP Tracing", Tool.Internalsite.Text)
         Assert.Equal("trace_on = false", File.ReadAllText(TraceInc).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub StartTraceWritesTheBatchWhoseSessionListsEachProvider()
+        Show()
+        StartTrace()
+        Assert.Equal("Stop Trace", Tool.Trace.Text)
+        Assert.Equal("Trace Running", Tool.NotifyIcon1.Text)
+        Dim batch = File.ReadAllLines(Server & "/Temp/TraceOn.bat")
+        Assert.StartsWith("set TRACE_FORMAT_SEARCH_PATH=", batch(0))
+        Assert.StartsWith("set TRACE_FORMAT_PREFIX=", batch(1))
+        Assert.Contains(" -start Forefront_UAG ", batch(2))
+        Assert.All(batch.Skip(3), Sub(line) Assert.Contains(" -enable Forefront_UAG -flags 31 -guid #", line))
+        Dim providers = File.ReadAllLines(TraceFile).Where(Function(line) line.StartsWith("provider ")).Select(Function(line) line.Split(" "c)(1))
+        Assert.Equal(batch.Skip(2).Select(Function(line) line.Substring(line.IndexOf("#") + 1)).Where(Function(guid) guid <> ""), providers)
+    End Sub
+
+    <Fact>
+    Public Sub StopTraceStopsTheSessionAndPacksTheTraceIntoACabOnTheDesktop()
+        Show()
+        StartTrace()
+        Answers.Enqueue(DialogResult.Yes)
+        Tool.Trace.PerformClick()
+        Assert.Equal("Start Trace", Tool.Trace.Text)
+        Assert.Equal("Trace Stopped", Tool.NotifyIcon1.Text)
+        WaitFor(Function() File.Exists(ExplorerLog) AndAlso CabOnDesktop() IsNot Nothing AndAlso Run("gcab", "-t """ & CabOnDesktop() & """").Contains("forefront_UAG.bin"))
+        Dim cabName = Path.GetFileName(CabOnDesktop())
+        Assert.StartsWith("UAG_Trace_" & Environment.MachineName & "_", cabName)
+        Assert.DoesNotContain(":", cabName)
+        Assert.Equal({"Create CAB file " & Desktop & "\" & cabName & " on your desktop?"}, Messages)
+        Assert.Equal(Desktop, File.ReadAllLines(ExplorerLog)(0))
+        WaitFor(Function() Not File.Exists(Session))
+    End Sub
+
+    <Fact>
+    Public Sub StopTraceAsksFirstForALargeTraceAndPacksItBeforeExplorerOpens()
+        Show()
+        StartTrace()
+        Using trace = File.OpenWrite(TraceFile)
+            trace.SetLength(11000000)
+        End Using
+        Answers.Enqueue(DialogResult.Yes)
+        Answers.Enqueue(DialogResult.Yes)
+        Tool.Trace.PerformClick()
+        Assert.Equal("The trace file appears to be large (11 MB), so the compression operation may take time. Proceed?", Messages(1))
+        Assert.Contains("forefront_UAG.bin", Run("gcab", "-t """ & CabOnDesktop() & """"))
+        WaitFor(Function() File.Exists(ExplorerLog))
+        Assert.Contains(Path.GetFileName(CabOnDesktop()), File.ReadAllLines(ExplorerLog))
+    End Sub
+
+    <Fact>
+    Public Sub StopTraceWithoutACabOffersTheTraceFolder()
+        Show()
+        StartTrace()
+        Answers.Enqueue(DialogResult.No)
+        Answers.Enqueue(DialogResult.Yes)
+        Tool.Trace.PerformClick()
+        Assert.Equal("The trace file is ForefrontUAG.BIN in c:\windows\debug. Open folder?", Messages(1))
+        WaitFor(Function() File.Exists(ExplorerLog))
+        ' Mono's Process.Start drops the backslashes of the folder it hands on.
+        Assert.Equal("c:windowsdebug", File.ReadAllLines(ExplorerLog)(0).Replace("\", ""))
+        Assert.Null(CabOnDesktop())
     End Sub
 End Class
