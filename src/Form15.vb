@@ -43,7 +43,11 @@ Public Class Form15
         Shell(sTraceOff, AppWinStyle.Hide)
         ' Likewise forces trace.inc to trace_on = false, matching the initial "Enable ASP Tracing"
         ' text.
-        DisableInternalSite()
+        Try
+            DisableInternalSite()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
     End Sub
     ''' <summary>
     ''' The designer enables this timer at 10000 ms, so the form is hidden about 10 seconds after
@@ -121,6 +125,10 @@ Public Class Form15
             Dim mResult As MsgBoxResult
             mResult = MsgBox("Create CAB file " & sOutFile & " on your desktop?", MsgBoxStyle.YesNo)
             If mResult = MsgBoxResult.Yes Then
+                If Not My.Computer.FileSystem.GetFileInfo("c:\windows\debug\forefront_UAG.bin").Exists Then
+                    MsgBox("The trace file c:\windows\debug\forefront_UAG.bin was not found.")
+                    Exit Sub
+                End If
                 ' Bytes divided by 1,000,000, so 25,700,000 bytes gives 25.7, which Int shows as
                 ' 25 MB.
                 Dim sizeb As Double = My.Computer.FileSystem.GetFileInfo("c:\windows\debug\forefront_UAG.bin").Length / 1000000
@@ -148,13 +156,18 @@ Public Class Form15
 
     Private Sub Internalsite_Click(sender As Object, e As EventArgs) Handles Internalsite.Click
         ' Menu text is the only record of which state trace.inc was last set to.
-        If Internalsite.Text = "Enable ASP Tracing" Then
-            EnableInternalSite()
-            Internalsite.Text = "Disable ASP Tracing"
-        Else
-            DisableInternalSite()
-            Internalsite.Text = "Enable ASP Tracing"
-        End If
+        Try
+            If Internalsite.Text = "Enable ASP Tracing" Then
+                EnableInternalSite()
+                Internalsite.Text = "Disable ASP Tracing"
+            Else
+                DisableInternalSite()
+                Internalsite.Text = "Enable ASP Tracing"
+            End If
+        Catch ex As Exception
+            ' trace.inc could not be read or written, so the menu text stays as it was.
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     ''' <summary>

@@ -154,6 +154,20 @@ Public Class Form15Tests
     End Sub
 
     <Fact>
+    Public Sub WithoutTraceIncStartAndAspTracingSaySoAndTheMenuKeepsItsState()
+        File.Delete(TraceInc)
+        Try
+            Show().Internalsite.PerformClick()
+        Finally
+            File.WriteAllText(TraceInc, "trace_on = false")
+        End Try
+        Assert.Equal(2, Messages.Count)
+        Assert.All(Messages, Sub(message) Assert.Contains("trace.inc", message))
+        Assert.Equal("Enable ASP Tracing", Tool.Internalsite.Text)
+        Assert.False(Tool.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub StartTraceWritesTheBatchWhoseSessionListsEachProvider()
         Show()
         StartTrace()
@@ -213,5 +227,22 @@ Public Class Form15Tests
         ' Mono's Process.Start drops the backslashes of the folder it hands on.
         Assert.Equal("c:windowsdebug", File.ReadAllLines(ExplorerLog)(0).Replace("\", ""))
         Assert.Null(CabOnDesktop())
+    End Sub
+
+    <Fact>
+    Public Sub StopTraceWhenNoTraceFileWasMadeSaysSoAndPacksNothing()
+        Dim debugFolder = Path.GetDirectoryName(TraceFile)
+        Directory.Move(debugFolder, debugFolder & ".kept")
+        Try
+            Show(sessionLeftRunning:=False).Trace.PerformClick()
+            WaitFor(Function() File.Exists(Session))
+            Answers.Enqueue(DialogResult.Yes)
+            Tool.Trace.PerformClick()
+        Finally
+            Directory.Move(debugFolder & ".kept", debugFolder)
+        End Try
+        Assert.Equal("The trace file c:\windows\debug\forefront_UAG.bin was not found.", Messages(1))
+        Assert.Null(CabOnDesktop())
+        Assert.False(File.Exists(ExplorerLog))
     End Sub
 End Class
