@@ -98,7 +98,6 @@ Public Class Form15
             ' Split on ";" gives one array element per GUID, and each element becomes one -enable
             ' line below.
             Dim sFlagsArray() As String = Split(GUIDS.TrimEnd(";"c), ";")
-            Dim sFlags As String = ""
             For LoopCounter As Integer = 0 To UBound(sFlagsArray)
                 BatchContent = BatchContent & """" & sTraceLoggerPlace & """" & " " & FlagString & sFlagsArray(LoopCounter) & vbCrLf
             Next
